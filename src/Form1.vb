@@ -309,7 +309,7 @@ Public Class Form1
         'The code below can be applied to any project that needs to populate an Excel workbook
 
         'Early binding would be much faster. Unfortunately this code was generated quickly so it uses late binding
-        Dim AppObject As Object = Activator.CreateInstance(Type.GetTypeFromProgID("Excel.Application"))
+        Dim AppObject As Object = CreateObject("Excel.Application")
         Dim WorkbookObject As Object = AppObject.Workbooks.Add
         Dim TablesSheet As Object, ColumnsSheet As Object, RelationshipsSheet As Object, ProceduresSheet As Object
         Dim XRefSheet As Object, TriggersSheet As Object, ParametersSheet As Object
