@@ -22,14 +22,16 @@ Namespace Microsoft.SqlServer.Management.Smo
     Public Class SmoApplication
         ''' <summary>
         ''' Sends a SQL Server Browser request (UDP 1434) to each host in the setting
-        ''' SQL_BROWSER_HOSTS (comma-separated, default this machine) and lists the instances that
-        ''' answer: a default instance by its server name, a named one as server\instance.
+        ''' SQL_BROWSER_HOSTS (comma-separated, default this machine as localhost) and lists the
+        ''' instances that answer: a default instance by the host's name, a named one as
+        ''' host\instance. The host's name is the one asked, since Mono resolves this machine's own
+        ''' name to its network address rather than to loopback.
         ''' </summary>
         Public Shared Function EnumAvailableSqlServers(ByVal localOnly As Boolean) As DataTable
             Dim servers As New DataTable()
             servers.Columns.Add("Name", GetType(String))
             Dim hosts As String = Environment.GetEnvironmentVariable("SQL_BROWSER_HOSTS")
-            If String.IsNullOrEmpty(hosts) Then hosts = Environment.MachineName
+            If String.IsNullOrEmpty(hosts) Then hosts = "localhost"
             For Each host As String In hosts.Split(","c)
                 Using udp As New UdpClient()
                     udp.Client.ReceiveTimeout = 2000
@@ -40,9 +42,8 @@ Namespace Microsoft.SqlServer.Management.Smo
                         ' The answer is 0x05, a two-byte length, then "key;value;" pairs, ";;" after each instance.
                         For Each instance As String In Encoding.ASCII.GetString(reply, 3, reply.Length - 3).Split(New String() {";;"}, StringSplitOptions.RemoveEmptyEntries)
                             Dim fields As String() = instance.Split(";"c)
-                            Dim serverName As String = fields(Array.IndexOf(fields, "ServerName") + 1)
                             Dim instanceName As String = fields(Array.IndexOf(fields, "InstanceName") + 1)
-                            servers.Rows.Add(If(instanceName = "MSSQLSERVER", serverName, serverName & "\" & instanceName))
+                            servers.Rows.Add(If(instanceName = "MSSQLSERVER", host.Trim(), host.Trim() & "\" & instanceName))
                         Next
                     Catch ex As SocketException
                         ' No SQL Server Browser answered on this host.

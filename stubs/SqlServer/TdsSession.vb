@@ -102,7 +102,7 @@ Friend Class TdsSession
         Dim database As String = Encoding.Unicode.GetString(message, BitConverter.ToUInt16(message, 68), BitConverter.ToUInt16(message, 70) * 2)
         If database = "" Then database = DefaultDatabase
         Try
-            pg = New NpgsqlConnection(New NpgsqlConnectionStringBuilder(Postgres) With {.Database = database}.ConnectionString)
+            pg = New NpgsqlConnection(New NpgsqlConnectionStringBuilder(Postgres) With {.Database = database, .Pooling = False}.ConnectionString)
             pg.Open()
         Catch ex As Exception
             Fail(4060, 11, "Cannot open database """ & database & """ requested by the login. The login failed.")
@@ -133,13 +133,9 @@ Friend Class TdsSession
                 ' SQL Server takes an empty batch and does nothing.
             ElseIf Match(sql, "^\s*EXEC(?:UTE)?\s+(?:\[?dbo\]?\.)?\[?(\w+)\]?\s*(.*)$", found) Then
                 If Not Execute(found.Groups(1).Value, found.Groups(2).Value) Then Return
-            ElseIf Match(sql, "^\s*CREATE\s+PROC(?:EDURE)?\s+(?:\[?dbo\]?\.)?\[?(\w+)", found) Then
-                Dim counterpart As String = Directory.GetFiles(Path.Combine(AppContext.BaseDirectory, "Procedures"), "*.sql").FirstOrDefault(Function(f) Path.GetFileNameWithoutExtension(f).Equals(found.Groups(1).Value, StringComparison.OrdinalIgnoreCase))
-                If counterpart Is Nothing Then
-                    Fail(50000, 16, "The SQL Server stand-in has no PostgreSQL counterpart of procedure '" & found.Groups(1).Value & "'.")
-                    Return
-                End If
-                Run(File.ReadAllText(counterpart))
+            ElseIf Match(sql, "^\s*CREATE\s+PROC(?:EDURE)?\s+(?:\[?dbo\]?\.)?\[?(\w+)", found) AndAlso Counterpart(found.Groups(1).Value) IsNot Nothing Then
+                ' A T-SQL procedure of the install script: its PostgreSQL counterpart is made instead.
+                Run(File.ReadAllText(Counterpart(found.Groups(1).Value)))
             ElseIf Match(sql, "^\s*DROP\s+PROC(?:EDURE)?\s+(IF\s+EXISTS\s+)?(?:\[?dbo\]?\.)?\[?(\w+)\]?\s*$", found) Then
                 Run("DROP ROUTINE " & found.Groups(1).Value & found.Groups(2).Value)
             ElseIf Match(sql, "^\s*SELECT\s+name\s+FROM\s+(?:master\.)?sys\.databases\s*$", found) Then
@@ -152,6 +148,10 @@ Friend Class TdsSession
             Fail(50000, 16, ex.MessageText)
         End Try
     End Sub
+
+    Private Shared Function Counterpart(ByVal name As String) As String
+        Return Directory.GetFiles(Path.Combine(AppContext.BaseDirectory, "Procedures"), "*.sql").FirstOrDefault(Function(f) Path.GetFileNameWithoutExtension(f).Equals(name, StringComparison.OrdinalIgnoreCase))
+    End Function
 
     Private Shared Function Match(ByVal sql As String, ByVal pattern As String, ByRef found As Match) As Boolean
         found = Regex.Match(sql, pattern, RegexOptions.IgnoreCase Or RegexOptions.Singleline)

@@ -1,0 +1,72 @@
+Imports System.Data.SqlClient
+
+Public Class DalTests
+    Public Sub New()
+        StandIn.Run("DROP TABLE IF EXISTS notes", "CREATE TABLE notes (id int PRIMARY KEY, body varchar(20), done boolean)")
+    End Sub
+
+    Private Shared Function Count(ByVal table As String) As Integer
+        Return CInt(New DAL(StandIn.Connection).GetDataTable("SELECT count(*) AS n FROM " & table).Rows(0)(0))
+    End Function
+
+    <Fact>
+    Public Sub GetDataTableReturnsTheRowsWithTheirTypes()
+        StandIn.Run("INSERT INTO notes VALUES (1, 'first', TRUE), (2, NULL, FALSE)")
+        Dim table As DataTable = New DAL(StandIn.Connection).GetDataTable("SELECT id, body, done FROM [notes] ORDER BY id")
+        Assert.Equal(2, table.Rows.Count)
+        Assert.Equal(New Object() {1, "first", True}, table.Rows(0).ItemArray)
+        Assert.Equal(DBNull.Value, table.Rows(1)("body"))
+        Assert.Null(New DAL(StandIn.Connection).GetDataTable("SELECT nothing FROM nowhere"))
+    End Sub
+
+    <Fact>
+    Public Sub GetMultipleDataTablesKeysEachResultSetAndReportsIt()
+        Dim dal As New DAL(StandIn.Connection)
+        Dim messages As New List(Of String)
+        AddHandler dal.Feedback, Sub(message) messages.Add(message)
+        Dim tables As SortedList(Of Integer, DataTable) = dal.GetMultipleDataTables("SELECT 1 AS a; SELECT 'x' AS b UNION ALL SELECT 'y'")
+        Assert.Equal(New Integer() {0, 1}, tables.Keys)
+        Assert.Equal(2, tables(1).Rows.Count)
+        Assert.Equal(New String() {"Dataset #1 has been added.", "Dataset #2 has been added."}, messages)
+    End Sub
+
+    <Fact>
+    Public Sub RunNonQueryAndExecuteProcGiveNothingOrTheError()
+        Assert.Null(New DAL(StandIn.Connection).RunNonQuery("INSERT INTO notes (id) VALUES (1)"))
+        Assert.IsType(Of SqlException)(New DAL(StandIn.Connection).RunNonQuery("INSERT INTO notes (id) VALUES (1)"))
+        Assert.Null(New DAL(StandIn.Connection).ExecuteProc("add_customer", New Object() {7, "'Ann'"}))
+        Assert.Equal("Ann", New DAL(StandIn.Connection).GetDataTable("SELECT name FROM customers WHERE id = 7").Rows(0)(0))
+        StandIn.Run("DELETE FROM customers WHERE id = 7")
+        Dim missing = Assert.IsType(Of SqlException)(New DAL(StandIn.Connection).ExecuteProc("NoSuchProcedure", New Object() {}))
+        Assert.Equal("Could not find stored procedure 'NoSuchProcedure'.", missing.Errors(0).Message)
+    End Sub
+
+    <Fact>
+    Public Sub PerformTransactionCommitsAllOrNone()
+        Assert.True(New DAL(StandIn.Connection).PerformTransaction(StandIn.Commands("INSERT INTO notes (id) VALUES (1);INSERT INTO notes (id) VALUES (2)")))
+        Assert.Equal(2, Count("notes"))
+        Dim dal As New DAL(StandIn.Connection)
+        Assert.False(dal.PerformTransaction(StandIn.Commands("INSERT INTO notes (id) VALUES (3);INSERT INTO notes (id) VALUES (1)")))
+        Assert.Contains("duplicate key", dal.LastException.Message)
+        Assert.Equal(2, Count("notes"))
+    End Sub
+
+    <Fact>
+    Public Sub PerformBulkCommandsStopsAtTheFirstFailureUnlessIgnoringErrors()
+        Dim commands As SortedList(Of Integer, String) = StandIn.Commands("INSERT INTO notes (id) VALUES (1);INSERT INTO nowhere VALUES (1);INSERT INTO notes (id) VALUES (2);INSERT INTO notes (id) VALUES (1)")
+        Dim stopping As New DAL(StandIn.Connection)
+        Assert.Null(stopping.PerformBulkCommands(commands, False))
+        Assert.Contains("nowhere", stopping.LastException.Message)
+        Assert.Equal(1, Count("notes"))
+        Dim ignoring As New DAL(StandIn.Connection)
+        Assert.Null(ignoring.PerformBulkCommands(commands, True))
+        Assert.Contains("duplicate key", ignoring.LastException.Message)
+        Assert.Equal(2, Count("notes"))
+    End Sub
+
+    <Fact>
+    Public Sub AFailedConnectionSetsLastException()
+        Dim dal As New DAL("Data Source=" & StandIn.Server & ";Initial Catalog=nosuchdatabase;Integrated Security=True")
+        Assert.Contains("nosuchdatabase", dal.LastException.Message)
+    End Sub
+End Class
