@@ -1,4 +1,8 @@
-' The database that the tests share, made anew on the running SQL Server stand-in.
+Imports Scripts = Generate_Data_Dictionary.My.Resources
+' The database that the tests share, made anew on the running SQL Server stand-in. The tests
+' share it, so they run one at a time.
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
 Public Class StandIn
     Public Const Server As String = "localhost"
     Public Const Database As String = "gddtests"
@@ -24,11 +28,18 @@ Public Class StandIn
         Next
     End Sub
 
+    ''' <summary>Runs Form1's install: the Uninstall then the Install script.</summary>
+    Public Shared Sub Install()
+        Dim dal As New DAL(Connection)
+        Assert.Null(dal.PerformBulkCommands(Commands(Scripts.Uninstall, Scripts.Install), False))
+        Assert.Null(dal.LastException)
+    End Sub
+
     ''' <summary>The commands of the given scripts split on ";" and keyed in order, as Form1 joins them.</summary>
-    Public Shared Function Commands(ByVal ParamArray scripts As String()) As SortedList(Of Integer, String)
+    Public Shared Function Commands(ByVal ParamArray texts As String()) As SortedList(Of Integer, String)
         Dim list As New SortedList(Of Integer, String)
-        For Each script As String In scripts
-            For Each command As String In Split(script, ";")
+        For Each text As String In texts
+            For Each command As String In Split(text, ";")
                 list.Add(list.Count, command)
             Next
         Next
