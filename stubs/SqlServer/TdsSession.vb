@@ -128,7 +128,7 @@ Friend Class TdsSession
     Private Sub Batch(ByVal sql As String)
         rowCount = 0
         Try
-            Dim found As Match
+            Dim found As Match = Nothing
             If sql.Trim() = "" Then
                 ' SQL Server takes an empty batch and does nothing.
             ElseIf Match(sql, "^\s*EXEC(?:UTE)?\s+(?:\[?dbo\]?\.)?\[?(\w+)\]?\s*(.*)$", found) Then
