@@ -125,12 +125,8 @@ Public Class Worksheet
         owner.ActiveSheet = Sheet
     End Sub
 
-    Public Sub Move(Optional ByVal Before As Worksheet = Nothing, Optional ByVal After As Worksheet = Nothing)
-        If After IsNot Nothing Then
-            Sheet.Position = If(Sheet.Position < After.Sheet.Position, After.Sheet.Position, After.Sheet.Position + 1)
-        Else
-            Sheet.Position = If(Sheet.Position < Before.Sheet.Position, Before.Sheet.Position - 1, Before.Sheet.Position)
-        End If
+    Public Sub Move(ByVal After As Worksheet)
+        Sheet.Position = If(Sheet.Position < After.Sheet.Position, After.Sheet.Position, After.Sheet.Position + 1)
     End Sub
 End Class
 
