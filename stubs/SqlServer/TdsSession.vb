@@ -129,13 +129,14 @@ Friend Class TdsSession
         rowCount = 0
         Try
             Dim found As Match = Nothing
+            Dim script As String = Nothing
             If sql.Trim() = "" Then
                 ' SQL Server takes an empty batch and does nothing.
             ElseIf Match(sql, "^\s*EXEC(?:UTE)?\s+(?:\[?dbo\]?\.)?\[?(\w+)\]?\s*(.*)$", found) Then
                 If Not Execute(found.Groups(1).Value, found.Groups(2).Value) Then Return
-            ElseIf Match(sql, "^\s*CREATE\s+PROC(?:EDURE)?\s+(?:\[?dbo\]?\.)?\[?(\w+)", found) AndAlso Counterpart(found.Groups(1).Value) IsNot Nothing Then
+            ElseIf Match(sql, "^\s*CREATE\s+PROC(?:EDURE)?\s+(?:\[?dbo\]?\.)?\[?(\w+)", found) AndAlso Counterpart(found.Groups(1).Value, script) Then
                 ' A T-SQL procedure of the install script: its PostgreSQL counterpart is made instead.
-                Run(File.ReadAllText(Counterpart(found.Groups(1).Value)))
+                Run(File.ReadAllText(script))
             ElseIf Match(sql, "^\s*DROP\s+PROC(?:EDURE)?\s+(IF\s+EXISTS\s+)?(?:\[?dbo\]?\.)?\[?(\w+)\]?\s*$", found) Then
                 Run("DROP ROUTINE " & found.Groups(1).Value & found.Groups(2).Value)
             ElseIf Match(sql, "^\s*SELECT\s+name\s+FROM\s+(?:master\.)?sys\.databases\s*$", found) Then
@@ -149,8 +150,9 @@ Friend Class TdsSession
         End Try
     End Sub
 
-    Private Shared Function Counterpart(ByVal name As String) As String
-        Return Directory.GetFiles(Path.Combine(AppContext.BaseDirectory, "Procedures"), "*.sql").FirstOrDefault(Function(f) Path.GetFileNameWithoutExtension(f).Equals(name, StringComparison.OrdinalIgnoreCase))
+    Private Shared Function Counterpart(ByVal name As String, ByRef script As String) As Boolean
+        script = Directory.GetFiles(Path.Combine(AppContext.BaseDirectory, "Procedures"), "*.sql").FirstOrDefault(Function(f) Path.GetFileNameWithoutExtension(f).Equals(name, StringComparison.OrdinalIgnoreCase))
+        Return script IsNot Nothing
     End Function
 
     Private Shared Function Match(ByVal sql As String, ByVal pattern As String, ByRef found As Match) As Boolean
