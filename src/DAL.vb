@@ -79,9 +79,12 @@ Public NotInheritable Class DAL
             CloseConnection()
             Return dt
         Catch ex As SqlException
-            ' Failures return Nothing without setting LastException.
+            ' Failures return Nothing, with SQL errors in LastException, and release the connection.
+            _LastException = ex
+            Dispose()
             Return Nothing
         Catch ex As Exception
+            Dispose()
             Return Nothing
         End Try
     End Function
@@ -123,8 +126,11 @@ Public NotInheritable Class DAL
             CloseConnection()
             Return SL
         Catch ex As SqlException
+            _LastException = ex
+            Dispose()
             Return Nothing
         Catch ex As Exception
+            Dispose()
             Return Nothing
         End Try
     End Function
@@ -161,12 +167,12 @@ Public NotInheritable Class DAL
     Public Function ExecuteProc(ByVal SP As String, ByVal params As Array) As Object
         Dim SQLCmd As New Text.StringBuilder
         SQLCmd.Append("EXEC dbo.")
-        SQLCmd.Append(SP)
+        SQLCmd.Append("[" & SP.Replace("]", "]]") & "]")
         SQLCmd.Append(" ")
         For i = 0 To params.Length - 1
-            ' Parameters are appended as raw text, so string values must carry their own quotes.
-            ' For example, SP "X" with {1, "'a'"} gives "EXEC dbo.X 1, 'a'".
-            SQLCmd.Append(params(i))
+            ' Values go as parameters @p0, @p1 and so on. For example, SP "X" with {1, "a"} gives
+            ' "EXEC dbo.[X] @p0, @p1" with @p0 = 1 and @p1 = "a".
+            SQLCmd.Append("@p" & i)
             SQLCmd.Append(", ")
         Next
         ' Remove the last comma.
@@ -183,6 +189,9 @@ Public NotInheritable Class DAL
 
             Using cmd As New SqlCommand(SQLCmd.ToString, sqlCn)
                 cmd.CommandTimeout = 0
+                For i = 0 To params.Length - 1
+                    cmd.Parameters.AddWithValue("@p" & i, params(i))
+                Next
                 cmd.ExecuteNonQuery()
             End Using
         Catch ex As SqlException
@@ -255,15 +264,15 @@ Public NotInheritable Class DAL
             Catch ex As SqlException
                 _LastException = ex
                 ' When IgnoreErrors is False, the first failure skips the remaining commands.
-                ' Either way LastException keeps only the latest failure, and the result is always
-                ' Nothing.
+                ' Either way LastException keeps only the latest failure, and the result is that
+                ' failure, or Nothing when none failed.
                 If IgnoreErrors = False Then
                     Exit For
                 End If
             End Try
         Next
         CloseConnection()
-        Return Nothing
+        Return _LastException
     End Function
 
     '----------------------------------------------------------------------------------
@@ -276,6 +285,7 @@ Public NotInheritable Class DAL
     '----------------------------------------------------------------------------------
     Public Sub Dispose() Implements System.IDisposable.Dispose
 
+        If sqlCn IsNot Nothing Then sqlCn.Dispose() ' Closes the connection if it is open.
         sqlCn = Nothing ' Make sure the connection is set to nothing.
         GC.Collect()
 

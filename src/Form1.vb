@@ -96,6 +96,9 @@ Public Class Form1
         Timer1.Enabled = False
         Me.lblFeedback.Text = ""
         Me.Cursor = Cursors.Default
+        If e.Error IsNot Nothing Then
+            MessageBox.Show("There was an error:" & Environment.NewLine & e.Error.ToString, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
+        End If
     End Sub
 
     Private Sub Form1_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
@@ -131,12 +134,13 @@ Public Class Form1
         ' With server S and database D this gives "Data Source=S;Initial Catalog=D;Integrated
         ' Security=True".
         TextBox2.Text = DataSource & ComboBox1.Text & InitialCatalog & ComboBox2.Text & IntegratedSecurity
-        TextBox1.Text = My.Computer.FileSystem.SpecialDirectories.MyDocuments & "\" & ComboBox1.Text & "-" & ComboBox2.Text & "-DataDictionary.xlsx"
+        ' A named instance such as S\I gives S_I in the file name, so the file stays in Documents.
+        TextBox1.Text = My.Computer.FileSystem.SpecialDirectories.MyDocuments & "\" & ComboBox1.Text.Replace("\", "_") & "-" & ComboBox2.Text & "-DataDictionary.xlsx"
     End Sub
 
     Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button1.Click
         Dim SaveAsDialog As New SaveFileDialog()
-        SaveAsDialog.FileName = ComboBox1.Text & "-" & ComboBox2.Text & "-DataDictionary.xlsx"
+        SaveAsDialog.FileName = ComboBox1.Text.Replace("\", "_") & "-" & ComboBox2.Text & "-DataDictionary.xlsx"
         SaveAsDialog.InitialDirectory = My.Computer.FileSystem.SpecialDirectories.MyDocuments
         SaveAsDialog.Filter = "Excel Workbooks (*.xlsx)|*.xlsx|All Files (*.*)|*.*"
         If SaveAsDialog.ShowDialog(Me) <> System.Windows.Forms.DialogResult.OK Then
@@ -361,7 +365,7 @@ Public Class Form1
 
             If rowCount > 0 Then
                 .Range("A2").Resize(rowCount, colCount).Value = GetDataAsObject(rowCount, colCount, dsScript(1))
-                .Range("A1:C" & rowCount + 1).AutoFilter()
+                .Range("A1:G" & rowCount + 1).AutoFilter()
             End If
             .Range("A1:G" & rowCount + 1).EntireColumn.Columns.AutoFit()
             .Activate()
@@ -388,7 +392,7 @@ Public Class Form1
 
             If rowCount > 0 Then
                 .Range("A2").Resize(rowCount, colCount).Value = GetDataAsObject(rowCount, colCount, dsScript(2))
-                .Range("A1:C" & rowCount + 1).AutoFilter()
+                .Range("A1:H" & rowCount + 1).AutoFilter()
             End If
             .Range("A1:H" & rowCount + 1).EntireColumn.Columns.AutoFit()
             .Activate()
@@ -477,7 +481,7 @@ Public Class Form1
 
             If rowCount > 0 Then
                 .Range("A2").Resize(rowCount, colCount).Value = GetDataAsObject(rowCount, colCount, dsScript(6))
-                .Range("A1:C" & rowCount + 1).AutoFilter()
+                .Range("A1:E" & rowCount + 1).AutoFilter()
             End If
             .Range("A1:E" & rowCount + 1).EntireColumn.Columns.AutoFit()
             .Activate()
@@ -489,10 +493,11 @@ Public Class Form1
         TablesSheet.Activate()
 
         Try
-            ' If saving fails, the error is only reported, and the cleanup below still runs, so
-            ' Excel is quit either way.
+            ' If saving fails, the error is reported and DoWork shows no success message. The
+            ' cleanup below still runs, so Excel is quit either way.
             WorkbookObject.SaveAs(TextBox1.Text)
         Catch ex As Exception
+            shouldReturn = True
             Dim answer As System.Windows.Forms.DialogResult = MessageBox.Show("There was a problem saving the file." & Environment.NewLine & "Do you want to see the error trace?", "Error", MessageBoxButtons.YesNo, MessageBoxIcon.Question)
             If answer = Windows.Forms.DialogResult.Yes Then
                 MessageBox.Show(ex.ToString, "Error", MessageBoxButtons.OK, MessageBoxIcon.Information)

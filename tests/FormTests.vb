@@ -15,6 +15,11 @@ Public Class FormTests
             form.ComboBox2.SelectedItem = StandIn.Database
             Assert.Equal(StandIn.Connection, form.TextBox2.Text)
             Assert.EndsWith("localhost-gddtests-DataDictionary.xlsx", form.TextBox1.Text)
+            ' A named instance's backslash must not make a folder of the server's name.
+            form.ComboBox1.Text = StandIn.Server & "\SQLEXPRESS"
+            form.ComboBox2.SelectedIndex = -1
+            form.ComboBox2.SelectedItem = StandIn.Database
+            Assert.Equal(My.Computer.FileSystem.SpecialDirectories.MyDocuments & "\localhost_SQLEXPRESS-gddtests-DataDictionary.xlsx", form.TextBox1.Text)
         End Using
     End Sub
 
@@ -46,5 +51,30 @@ Public Class FormTests
             Assert.Equal(1, tables.SheetView.SplitRow)
             Assert.Equal("Type", book.Worksheet("Parameters").Cell("E1").GetString())
         End Using
+    End Sub
+
+    <Fact>
+    Public Sub AFailureOnTheWorkerIsShown()
+        ' A GenerateDataDictionary that gives one result set, not seven.
+        StandIn.Run("DROP ROUTINE IF EXISTS GenerateDataDictionary", "CREATE FUNCTION GenerateDataDictionary() RETURNS int LANGUAGE sql AS $$ SELECT 1 $$")
+        Dim shown As New List(Of String)
+        Using form As New Form1(), closer As New System.Windows.Forms.Timer() With {.Interval = 50}
+            AddHandler closer.Tick, Sub()
+                                        For Each box As System.Windows.Forms.Form In System.Windows.Forms.Application.OpenForms.Cast(Of System.Windows.Forms.Form)().Where(Function(f) f IsNot form).ToArray()
+                                            shown.Add(box.Text)
+                                            box.Close()
+                                        Next
+                                    End Sub
+            form.Show()
+            closer.Start()
+            form.TextBox2.Text = StandIn.Connection
+            form.BackgroundWorker1.RunWorkerAsync()
+            Dim deadline As Date = Date.Now.AddSeconds(20)
+            While shown.Count = 0 AndAlso Date.Now < deadline
+                System.Windows.Forms.Application.DoEvents()
+                Thread.Sleep(10)
+            End While
+        End Using
+        Assert.Equal(New String() {"Error"}, shown)
     End Sub
 End Class

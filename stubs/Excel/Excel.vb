@@ -56,8 +56,11 @@ Public Class Workbook
 
     Public ReadOnly Property Worksheets As New Sheets(Me)
 
+    ''' <summary>Like Excel, this makes no missing folder: the file is opened first.</summary>
     Public Sub SaveAs(ByVal Filename As String)
-        Book.SaveAs(Filename)
+        Using file As New IO.FileStream(Filename, IO.FileMode.Create)
+            Book.SaveAs(file)
+        End Using
     End Sub
 End Class
 

@@ -17,6 +17,8 @@ Friend Class TdsSession
     Private transaction As NpgsqlTransaction
     Private transactionCount As Long
     Private rowCount As Long
+    ' The values of an sp_executesql call, by name, for the PostgreSQL command that its statement becomes.
+    Private parameters As Dictionary(Of String, Object)
 
     Public Sub New(ByVal connection As TcpClient)
         client = connection
@@ -33,6 +35,7 @@ Friend Class TdsSession
                     Case &H12 : Prelogin()
                     Case &H10 : Login(message)
                     Case &H1 : Batch(Encoding.Unicode.GetString(message, BitConverter.ToInt32(message, 0), message.Length - BitConverter.ToInt32(message, 0)))
+                    Case &H3 : Rpc(message)
                     Case &HE : TransactionRequest(message)
                     Case &H6 : Done(&H20)
                     Case Else : Fail(50000, 16, "The SQL Server stand-in does not take TDS messages of type " & type & ".")
@@ -198,6 +201,12 @@ Friend Class TdsSession
     Private Sub Run(ByVal sql As String)
         Dim cursors As New List(Of String)
         Using cmd As New NpgsqlCommand(sql, pg, transaction)
+            If parameters IsNot Nothing Then
+                For Each parameter As KeyValuePair(Of String, Object) In parameters
+                    cmd.Parameters.AddWithValue(parameter.Key, parameter.Value)
+                Next
+                parameters = Nothing
+            End If
             Using reader As NpgsqlDataReader = cmd.ExecuteReader()
                 Do
                     If reader.FieldCount = 1 AndAlso reader.GetDataTypeName(0) = "refcursor" Then
@@ -270,6 +279,64 @@ Friend Class TdsSession
         End While
         Done(&H11, rows)
     End Sub
+
+    ''' <summary>
+    ''' sp_executesql, as SqlClient sends a command with parameters: the statement runs as a batch
+    ''' and the values go to PostgreSQL as parameters of the same names.
+    ''' </summary>
+    Private Sub Rpc(ByVal message As Byte())
+        Dim position As Integer = BitConverter.ToInt32(message, 0)
+        Dim nameLength As UShort = BitConverter.ToUInt16(message, position)
+        Dim procedure As String = If(nameLength = UShort.MaxValue, "#" & BitConverter.ToUInt16(message, position + 2), Encoding.Unicode.GetString(message, position + 2, nameLength * 2))
+        position += If(nameLength = UShort.MaxValue, 4, 2 + nameLength * 2) + 2
+        If procedure <> "#10" AndAlso Not procedure.Equals("sp_executesql", StringComparison.OrdinalIgnoreCase) Then
+            Fail(50000, 16, "The SQL Server stand-in takes no remote procedure call but sp_executesql.")
+            Return
+        End If
+        Dim values As New List(Of KeyValuePair(Of String, Object))
+        Try
+            While position < message.Length
+                Dim name As String = Encoding.Unicode.GetString(message, position + 1, message(position) * 2)
+                position += 2 + message(position) * 2
+                values.Add(New KeyValuePair(Of String, Object)(name, ReadValue(message, position)))
+            End While
+        Catch ex As NotSupportedException
+            Fail(50000, 16, ex.Message)
+            Return
+        End Try
+        ' The statement, the parameters' declarations, then the values.
+        parameters = values.Skip(2).ToDictionary(Function(v) v.Key, Function(v) v.Value)
+        Batch(CStr(values(0).Value))
+        parameters = Nothing
+    End Sub
+
+    ''' <summary>Reads one parameter's type and value: integers, bits and nvarchar up to 4000.</summary>
+    Private Shared Function ReadValue(ByVal message As Byte(), ByRef position As Integer) As Object
+        Dim type As Byte = message(position)
+        If type = &H26 OrElse type = &H68 Then
+            Dim length As Byte = message(position + 2)
+            Dim start As Integer = position + 3
+            position = start + length
+            If length = 0 Then Return DBNull.Value
+            If type = &H68 Then Return message(start) <> 0
+            Select Case length
+                Case 1 : Return message(start)
+                Case 2 : Return BitConverter.ToInt16(message, start)
+                Case 4 : Return BitConverter.ToInt32(message, start)
+                Case Else : Return BitConverter.ToInt64(message, start)
+            End Select
+        ElseIf type = &HE7 AndAlso BitConverter.ToUInt16(message, position + 1) <> UShort.MaxValue Then
+            Dim length As UShort = BitConverter.ToUInt16(message, position + 8)
+            Dim start As Integer = position + 10
+            If length = UShort.MaxValue Then
+                position = start
+                Return DBNull.Value
+            End If
+            position = start + length
+            Return Encoding.Unicode.GetString(message, start, length)
+        End If
+        Throw New NotSupportedException("The SQL Server stand-in takes no parameters of TDS type " & type & ".")
+    End Function
 #End Region
 
 #Region "Transactions"
