@@ -287,9 +287,11 @@ Friend Class TdsSession
     Private Sub Rpc(ByVal message As Byte())
         Dim position As Integer = BitConverter.ToInt32(message, 0)
         Dim nameLength As UShort = BitConverter.ToUInt16(message, position)
-        Dim procedure As String = If(nameLength = UShort.MaxValue, "#" & BitConverter.ToUInt16(message, position + 2), Encoding.Unicode.GetString(message, position + 2, nameLength * 2))
+        ' The procedure comes by number (10 is sp_executesql) or by name.
+        Dim executeSql As Boolean = If(nameLength = UShort.MaxValue, BitConverter.ToUInt16(message, position + 2) = 10,
+                                       Encoding.Unicode.GetString(message, position + 2, nameLength * 2).Equals("sp_executesql", StringComparison.OrdinalIgnoreCase))
         position += If(nameLength = UShort.MaxValue, 4, 2 + nameLength * 2) + 2
-        If procedure <> "#10" AndAlso Not procedure.Equals("sp_executesql", StringComparison.OrdinalIgnoreCase) Then
+        If Not executeSql Then
             Fail(50000, 16, "The SQL Server stand-in takes no remote procedure call but sp_executesql.")
             Return
         End If
