@@ -53,7 +53,7 @@ Public Class frmExclusions
 #End Region
 
 #Region "DataGridView Events"
-    Private Sub DataGridDemo_CellContentClick(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewCellEventArgs) Handles DataGridView1.CellContentClick
+    Private Sub DataGridView1_CellContentClick(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewCellEventArgs) Handles DataGridView1.CellContentClick
         Dim dgv As DataGridView = CType(sender, DataGridView)
         If TypeOf dgv.CurrentCell Is DataGridViewCheckBoxCell Then
             AddDeleteException(dgv.CurrentCell.OwningColumn.Name)
