@@ -77,7 +77,6 @@ Public Class Form1
     ''' This runs on the worker thread, not the UI thread.
     ''' </summary>
     Private Sub BackgroundWorker1_DoWork(ByVal sender As Object, ByVal e As DoWorkEventArgs) Handles BackgroundWorker1.DoWork
-        Dim BackgroundWorker As BackgroundWorker = CType(sender, BackgroundWorker)
         Dim shouldReturn As Boolean
         GatherAndReportData(shouldReturn)
         If shouldReturn Then
