@@ -113,7 +113,7 @@ Public NotInheritable Class DAL
                     SL.Add(i, dt)
                     i = i + 1
                     ' After the first table the message reads "Dataset #1 has been added."
-                    RaiseEvent Feedback(Format("Dataset #" & i.ToString & " has been added.", ""))
+                    RaiseEvent Feedback("Dataset #" & i.ToString & " has been added.")
                     ' DataTable.Load moves the reader to the next result set and closes it after
                     ' the last one, so IsClosed is the only loop exit.
                     If sqlReader.IsClosed Then
