@@ -147,9 +147,10 @@ Public Class Range
     Public WriteOnly Property Value As Object
         Set(ByVal value As Object)
             Dim values As Array = TryCast(value, Array)
+            Dim first As IXLAddress = cells.RangeAddress.FirstAddress
             For Each cell As IXLCell In cells.Cells()
-                Dim row As Integer = cell.Address.RowNumber - cells.RangeAddress.FirstAddress.RowNumber
-                Dim column As Integer = cell.Address.ColumnNumber - cells.RangeAddress.FirstAddress.ColumnNumber
+                Dim row As Integer = cell.Address.RowNumber - first.RowNumber
+                Dim column As Integer = cell.Address.ColumnNumber - first.ColumnNumber
                 Dim item As Object = If(values Is Nothing, value, values.GetValue(row, column))
                 cell.Value = If(item Is Nothing OrElse IsDBNull(item), Blank.Value, XLCellValue.FromObject(item))
             Next
